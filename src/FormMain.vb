@@ -869,20 +869,20 @@ Public Class FormMain
         '並替え分類
         Select Case Setting.Manager.SystemSettings.LaunchMenu.Sort.Order
             Case Setting.SystemParameter.LaunchMenuParameter.SortParameter.OrderTypes.Natural
-                Array.Sort(dirList, New LaunchTime.SortComparers.NaturalComparer)
-                Array.Sort(fileList, New LaunchTime.SortComparers.NaturalComparer)
+                Array.Sort(Of IO.DirectoryInfo)(dirList, New LaunchTime.SortComparers.NaturalComparer)
+                Array.Sort(Of IO.FileInfo)(fileList, New LaunchTime.SortComparers.NaturalComparer)
 
             Case Setting.SystemParameter.LaunchMenuParameter.SortParameter.OrderTypes.CreationTime
-                Array.Sort(dirList, New LaunchTime.SortComparers.CreationTimeComparer)
-                Array.Sort(fileList, New LaunchTime.SortComparers.CreationTimeComparer)
+                Array.Sort(Of IO.DirectoryInfo)(dirList, New LaunchTime.SortComparers.CreationTimeComparer)
+                Array.Sort(Of IO.FileInfo)(fileList, New LaunchTime.SortComparers.CreationTimeComparer)
 
             Case Setting.SystemParameter.LaunchMenuParameter.SortParameter.OrderTypes.LastWriteTime
-                Array.Sort(dirList, New LaunchTime.SortComparers.LastWriteTimeComparer)
-                Array.Sort(fileList, New LaunchTime.SortComparers.LastWriteTimeComparer)
+                Array.Sort(Of IO.DirectoryInfo)(dirList, New LaunchTime.SortComparers.LastWriteTimeComparer)
+                Array.Sort(Of IO.FileInfo)(fileList, New LaunchTime.SortComparers.LastWriteTimeComparer)
 
             Case Else
-                Array.Sort(dirList, New LaunchTime.SortComparers.DictionaryComparer)
-                Array.Sort(fileList, New LaunchTime.SortComparers.DictionaryComparer)
+                Array.Sort(Of IO.DirectoryInfo)(dirList, New LaunchTime.SortComparers.DictionaryComparer)
+                Array.Sort(Of IO.FileInfo)(fileList, New LaunchTime.SortComparers.DictionaryComparer)
 
         End Select
 
