@@ -42,6 +42,11 @@ Public Class FormMain
 
     Private Sub FormMain_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
 
+        ' Mono raises Load again whenever ShowInTaskbar recreates the window, so this runs once.
+        Static Loaded As Boolean = False
+        If Loaded Then Return
+        Loaded = True
+
         '作者並びにプログラム情報を表示
         With My.Application.Info
             ' The title must contain at least two spaces, or {3} has no argument and Format

@@ -9,22 +9,17 @@ Public MustInherit Class Launcher
     Protected Shared ReadOnly ProgramDirectory As String = IO.Path.GetDirectoryName(Setting.Manager.SystemSettingsFileName)
     Protected Shared ReadOnly RegistryPath As String = IO.Path.Combine(ProgramDirectory, "LaunchMenu")
     ''' <summary>
-    ''' Each test script and the xdg-open below add a line here: the script's name and arguments,
-    ''' or the opened path.
+    ''' Each test script adds a line here: its name and arguments.
     ''' </summary>
     Protected Shared ReadOnly RanFile As String = IO.Path.Combine(ProgramDirectory, "ran.txt")
 
     Private Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public
 
     Protected Form As FormMain
-    Protected Dialogs As DialogAnswerer
-
-    Shared Sub New()
-        ' Mono's shell execute opens documents and folders with the first xdg-open on PATH.
-        Dim bin As String = IO.Path.Combine(ProgramDirectory, "testbin")
-        Script(IO.Path.Combine(bin, "xdg-open"), "echo ""$*"" >> '" & RanFile & "'")
-        Environment.SetEnvironmentVariable("PATH", bin & IO.Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
-    End Sub
+    ''' <summary>
+    ''' Answers OK to every dialog unless the test says otherwise.
+    ''' </summary>
+    Protected ReadOnly Dialogs As New DialogAnswerer(DialogResult.OK)
 
     ''' <summary>
     ''' Lays the registry folder anew: a name ending in "/" is a folder, a name ending in ".sh" a
@@ -57,10 +52,11 @@ Public MustInherit Class Launcher
     End Function
 
     ''' <summary>
-    ''' Writes the system settings file (defaults changed by configure), or deletes it, then
+    ''' Writes the system settings file (defaults changed by configure, or the text given), or
+    ''' deletes it, then
     ''' starts the program as LaunchTime.exe does and waits until it has shown itself.
     ''' </summary>
-    Protected Function Start(Optional configure As Action(Of Setting.SystemParameter) = Nothing, Optional waitShown As Boolean = True) As FormMain
+    Protected Function Start(Optional configure As Action(Of Setting.SystemParameter) = Nothing, Optional settingsText As String = Nothing, Optional waitShown As Boolean = True) As FormMain
         Setting.Manager.SystemSettings = New Setting.SystemParameter
         Setting.Manager.KeySettings = New Setting.KeyParameter
         IO.File.Delete(Setting.Manager.SystemSettingsFileName)
@@ -69,7 +65,7 @@ Public MustInherit Class Launcher
             configure(settings)
             WriteSettings(settings)
         End If
-        If Not IO.Directory.Exists(RegistryPath) Then Registry()
+        If settingsText IsNot Nothing Then IO.File.WriteAllText(Setting.Manager.SystemSettingsFileName, settingsText)
         Form = New FormMain
         Form.Show()
         If waitShown Then WaitFor(Function() Form.ntfTrayIcon.Visible)
@@ -139,7 +135,7 @@ Public MustInherit Class Launcher
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Dialogs?.Dispose()
+        Dialogs.Dispose()
         If Form IsNot Nothing AndAlso Not Form.IsDisposed Then Form.Close()
         Application.DoEvents()
     End Sub
@@ -154,20 +150,20 @@ Public Class DialogAnswerer
     Implements IDisposable
 
     Private WithEvents Clock As New Timer With {.Interval = 50}
-    Private ReadOnly Answer As Action(Of Form)
+    Public Answer As Action(Of Form)
     Private ReadOnly Seen As New List(Of Form)
     Public ReadOnly Texts As New List(Of String)
 
-    Sub New(answer As Action(Of Form))
-        Me.Answer = answer
+    Sub New(result As DialogResult)
+        AnswerWith(result)
         Clock.Start()
     End Sub
 
     ''' <summary>
     ''' Answers by the button of that result, as a user's click would.
     ''' </summary>
-    Sub New(result As DialogResult)
-        Me.New(Sub(dialog) Press(dialog, result))
+    Public Sub AnswerWith(result As DialogResult)
+        Answer = Sub(dialog) Press(dialog, result)
     End Sub
 
     Public Shared Sub Press(dialog As Form, result As DialogResult)
