@@ -27,10 +27,36 @@ Public Class SecretMenuTests
         Next
     End Sub
 
+    Private Sub RegisterKey(ParamArray inputs() As String)
+        IO.File.WriteAllText(Setting.Manager.keySettingsFileName, "<KeyParameter><Inputs><Input>" & String.Join("</Input><Input>", inputs) & "</Input></Inputs></KeyParameter>")
+    End Sub
+
+    <Theory>
+    <InlineData(True, True)>
+    <InlineData(False, False)>
+    Sub KeyDialog_CountsWheelNotchesOnlyWhereTheSettingAllowsThem(mouseWheel As Boolean, unlocked As Boolean)
+        Registry()
+        RegisterKey("WheelUp")
+        Try
+            Start(Sub(settings) settings.SecretMenu.MouseWheel = mouseWheel)
+            Dialogs.Answer = Sub(dialog)
+                                 dialog.GetType.GetMethod("OnMouseWheel", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(dialog, {New MouseEventArgs(MouseButtons.None, 0, 0, 0, 120)})
+                                 Type(dialog, Keys.Enter)
+                                 If dialog.DialogResult = DialogResult.None Then Type(dialog, Keys.Escape)
+                             End Sub
+
+            Form.tsmSecretMenuShow.PerformClick()
+
+            Assert.Equal(unlocked, Form.tsmSecretMenuHide.Enabled)
+        Finally
+            IO.File.Delete(Setting.Manager.keySettingsFileName)
+        End Try
+    End Sub
+
     <Fact>
     Sub KeyDialog_UnlocksOnlyForTheRegisteredKey()
         Registry(".hidden.txt", "shown.txt")
-        IO.File.WriteAllText(Setting.Manager.keySettingsFileName, "<KeyParameter><Inputs><Input>A</Input><Input>B</Input></Inputs></KeyParameter>")
+        RegisterKey("A", "B")
         Try
             Start()
             Dim message As String = Nothing
