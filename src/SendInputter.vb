@@ -27,7 +27,7 @@ Public Class SendInputter
         Public mi As MOUSEINPUT
     End Structure
 
-    <DllImport("user32.dll", SetLastError:=True)>
+    <DllImport("user32.dll")>
     Private Shared Function SendInput(nInputs As Integer, pInputs() As INPUT, cbSize As Integer) As Integer
     End Function
 

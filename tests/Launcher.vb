@@ -34,17 +34,12 @@ Public MustInherit Class Launcher
             If entry.EndsWith("/") Then
                 IO.Directory.CreateDirectory(path)
             ElseIf entry.EndsWith(".sh") Then
-                Script(path, "echo ""$(basename ""$0"") $*"" >> '" & RanFile & "'")
+                IO.File.WriteAllText(path, "#!/bin/sh" & vbLf & "echo ""$(basename ""$0"") $*"" >> '" & RanFile & "'" & vbLf)
+                Process.Start("chmod", "+x """ & path & """").WaitForExit()
             Else
                 IO.File.WriteAllText(path, entry)
             End If
         Next
-    End Sub
-
-    Protected Shared Sub Script(path As String, command As String)
-        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(path))
-        IO.File.WriteAllText(path, "#!/bin/sh" & vbLf & command & vbLf)
-        Process.Start("chmod", "+x """ & path & """").WaitForExit()
     End Sub
 
     Protected Shared Function Ran() As String
@@ -53,8 +48,8 @@ Public MustInherit Class Launcher
 
     ''' <summary>
     ''' Writes the system settings file (defaults changed by configure, or the text given), or
-    ''' deletes it, then
-    ''' starts the program as LaunchTime.exe does and waits until it has shown itself.
+    ''' deletes it, then starts the program as LaunchTime.exe does and waits until it has shown
+    ''' itself.
     ''' </summary>
     Protected Function Start(Optional configure As Action(Of Setting.SystemParameter) = Nothing, Optional settingsText As String = Nothing, Optional waitShown As Boolean = True) As FormMain
         Setting.Manager.SystemSettings = New Setting.SystemParameter
