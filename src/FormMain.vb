@@ -1365,7 +1365,7 @@ Public Class FormMain
         End If
 
         If OptionLevel >= 1 Then
-            If Clipboard.ContainsFileDropList Then
+            If Clipboard.ContainsFileDropList AndAlso Clipboard.GetFileDropList IsNot Nothing Then
                 Dim separator As String = " "
                 ' Each dropped file is quoted and joined by spaces. Two copied files C:\a.txt and
                 ' C:\b c.txt give "C:\a.txt" "C:\b c.txt".

@@ -17,7 +17,7 @@ Public Class ItemTests
         Registry("run.sh")
         Start()
         OpenLaunchMenu()
-        Clipboard.SetText("from clipboard")
+        Copy("from clipboard")
 
         ClickItem("run", MouseButtons.Left)
         WaitFor(Function() Ran() = "run.sh " & vbLf)
@@ -31,7 +31,7 @@ Public Class ItemTests
         Registry("run.sh")
         Start()
         OpenLaunchMenu()
-        Clipboard.SetText("edited")
+        Copy("edited")
         Dialogs.AnswerWith(DialogResult.Cancel)
 
         ClickItem("run", MouseButtons.Middle)

@@ -47,6 +47,17 @@ Public MustInherit Class Launcher
     End Function
 
     ''' <summary>
+    ''' Copies a text as a user does in another program: xclip, not this process, owns the clipboard.
+    ''' </summary>
+    Protected Shared Sub Copy(text As String)
+        Dim xclip As Process = Process.Start(New ProcessStartInfo("xclip", "-selection clipboard") With {.UseShellExecute = False, .RedirectStandardInput = True})
+        xclip.StandardInput.Write(text)
+        xclip.StandardInput.Close()
+        xclip.WaitForExit()
+        WaitFor(Function() Clipboard.GetText = text)
+    End Sub
+
+    ''' <summary>
     ''' Writes the system settings file (defaults changed by configure, or the text given), or
     ''' deletes it, then starts the program as LaunchTime.exe does and waits until it has shown
     ''' itself.
