@@ -316,8 +316,8 @@ Public Class FormMain
 
     Private Sub btnClose_Click(sender As Object, e As EventArgs) Handles btnClose.Click
         Opacity = 0
-        Visible = False
         ShowInTaskbar = False
+        Visible = False
 
         tsmSecretMenu.Enabled = True
 

@@ -65,6 +65,7 @@ Public Class SystemMenuTests
         Form.btnClose.PerformClick()
 
         Assert.False(Form.Visible)
+        WaitFor(Function() Process.Start(New ProcessStartInfo("xwininfo", "-id " & Form.Handle.ToString) With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd.Contains("IsUnMapped"))
         Assert.True(Form.tsmSecretMenu.Enabled)
     End Sub
 
