@@ -6,5 +6,5 @@ dotnet build stubs/SettingConsole -nologo -v q
 dotnet build tests -nologo -v q
 for out in src/bin/Debug/net48 tests/bin/Debug/net48; do
   gcc -shared -fPIC -o "$out/libshlwapi.so" stubs/shlwapi.c
-  gcc -shared -fPIC -o "$out/libuser32.so" stubs/user32.c -lX11 -lXtst
+  gcc -shared -fPIC -o "$out/libuser32.so" stubs/user32.c -lX11 -lXtst -lgdiplus
 done

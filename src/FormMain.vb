@@ -306,7 +306,9 @@ Public Class FormMain
     Private Sub picIcon_Paint(sender As Object, e As PaintEventArgs) Handles picIcon.Paint
         With e.Graphics
             .DrawIcon(Icon, 0, 0)
-            .DrawIcon(New Icon(Icon, 16, 16), 7, 36)
+            Using SmallIcon As New Icon(Icon, 16, 16)
+                .DrawIcon(SmallIcon, 7, 36)
+            End Using
             .DrawImage(Setting.SystemParameter.TaskTrayParameter.IconParameter.GetImage(Setting.Manager.SystemSettings.TaskTray.Icon.Type), 7, 56)
             .DrawImage(My.Resources.DWs, 7, picIcon.ClientRectangle.Bottom - 16)
         End With
@@ -409,11 +411,16 @@ Public Class FormMain
 
     End Sub
 
+    <Runtime.InteropServices.DllImport("user32.dll")>
+    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
+    End Function
+
     Private Sub ChangeTaskTrayIcon(Optional ByVal renewal As Boolean = False)
 
         Static ProgressBrush(1) As SolidBrush
 
         Static IconImage As Bitmap
+        Static TrayIconHandle As IntPtr
         Static RelocationRectangle As Rectangle
         Static BuildingRectangle, HoverRectangle As Rectangle
 
@@ -468,14 +475,20 @@ Public Class FormMain
                 End If
 
                 If OpenCloseAnimation <> 0 Then
-                    g.FillRectangle(New SolidBrush(Color.FromArgb(128, Color.White)), RelocationRectangle)
+                    Using Veil As New SolidBrush(Color.FromArgb(128, Color.White))
+                        g.FillRectangle(Veil, RelocationRectangle)
+                    End Using
                     ' Absolute value 1 draws the closed-lock image and 2 the open one. The sign
                     ' only records the direction of the sequence.
                     g.DrawImage(If(Math.Abs(OpenCloseAnimation) = 1, tsmSecretMenuHide, tsmSecretMenuShow).Image, RelocationRectangle)
                 End If
 
             End Using
-            ntfTrayIcon.Icon = Icon.FromHandle(TrayImage.GetHicon)
+            ' Icon.FromHandle does not own the handle, so the one it replaces is destroyed here.
+            Dim OldHandle As IntPtr = TrayIconHandle
+            TrayIconHandle = TrayImage.GetHicon
+            ntfTrayIcon.Icon = Icon.FromHandle(TrayIconHandle)
+            If OldHandle <> IntPtr.Zero Then DestroyIcon(OldHandle)
             My.Application.DoEvents()
             ' The image is cloned because TrayImage is disposed at the end of the Using.
             If IconClone Then PeculiarlyItem(0).Image = CType(TrayImage.Clone, Image)
@@ -788,9 +801,10 @@ Public Class FormMain
         With parentItem.DropDown
 
             .Items.Clear()
+            parentItem.Font = New Font(parentItem.Font, FontStyle.Regular)
 
             ' The layer's Tag is the folder path set by NewMenuStrip. Clear also removes the
-            ' marker.
+            ' marker, and the italic unbuilt style goes with it.
             If IO.Directory.Exists(CStr(.Tag)) Then
                 LaunchMenuItemAppend(.Items, CStr(.Tag), depthCounter)
                 OperationItemAppend(.Items, False)
@@ -984,7 +998,10 @@ Public Class FormMain
             Dim ItemName As String = If(Setting.Manager.SystemSettings.LaunchMenu.ShowExtension, item.Name, IO.Path.GetFileNameWithoutExtension(item.Name))
             ' ExtractAssociatedIcon failing throws into LaunchMenuItemAppend, ending that layer's
             ' build.
-            Dim FileIcon As Bitmap = GetJustIconImage(Icon.ExtractAssociatedIcon(item.FullName))
+            Dim FileIcon As Bitmap
+            Using AssociatedIcon As Icon = Icon.ExtractAssociatedIcon(item.FullName)
+                FileIcon = GetJustIconImage(AssociatedIcon)
+            End Using
 
             ' Tag holds the full path, read by the click handler and BatchRun.
             FileItem = New ToolStripMenuItem(ItemName, FileIcon, AddressOf MenuFileItem_Click) With {

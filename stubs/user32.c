@@ -1,12 +1,15 @@
 /*
- * Stand-in for user32.dll's SendInput, which does not exist off Windows.
+ * Stand-in for user32.dll's SendInput and DestroyIcon, which do not exist off Windows.
  * Built into libuser32.so, which Mono loads for DllImport("user32.dll").
- * Replays mouse INPUTs (relative moves, right button down and up) on the X display through the
- * XTest extension and returns the number of inputs sent.
+ * SendInput replays mouse INPUTs (relative moves, right button down and up) on the X display
+ * through the XTest extension and returns the number of inputs sent.
+ * DestroyIcon frees an icon handle from Mono's Bitmap.GetHicon, which is a libgdiplus image.
  */
 #include <stdint.h>
 #include <X11/Xlib.h>
 #include <X11/extensions/XTest.h>
+
+int GdipDisposeImage(void *image);
 
 #define INPUT_MOUSE 0
 #define MOUSEEVENTF_MOVE 0x0001
@@ -43,4 +46,9 @@ unsigned int SendInput(unsigned int count, const INPUT *inputs, int size)
     XSync(display, False);
     XCloseDisplay(display);
     return sent;
+}
+
+int DestroyIcon(void *icon)
+{
+    return GdipDisposeImage(icon) == 0;
 }

@@ -74,6 +74,48 @@ Public Class MenuTests
         Assert.Same(Form.ctxSystemMenu, Form.ntfTrayIcon.ContextMenuStrip)
     End Sub
 
+    <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential)>
+    Private Structure MallocInfo
+        Public Arena, Ordblks, Smblks, Hblks, Hblkhd, Usmblks, Fsmblks, Uordblks, Fordblks, Keepcost As Long
+    End Structure
+
+    ''' <summary>
+    ''' glibc's figures of its heap, where the images behind icons live: Uordblks is the memory in use.
+    ''' </summary>
+    <Runtime.InteropServices.DllImport("libc.so.6")>
+    Private Shared Function mallinfo2() As MallocInfo
+    End Function
+
+    ''' <summary>
+    ''' Runs the message loop until the tray icon has been redrawn this many times, then returns
+    ''' the native memory in use.
+    ''' </summary>
+    Private Function MemoryAfterRedraws(count As Integer) As Long
+        Dim shown As Icon = Form.ntfTrayIcon.Icon
+        WaitFor(Function()
+                    If Form.ntfTrayIcon.Icon IsNot shown Then shown = Form.ntfTrayIcon.Icon : count -= 1
+                    Return count <= 0
+                End Function, 30000)
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+        Return mallinfo2().Uordblks
+    End Function
+
+    <Fact>
+    Sub HoverPie_ReleasesTheIconThatEachRedrawReplaces()
+        Registry("a.txt")
+        Start(Sub(settings)
+                  settings.TaskTray.HoverPopupper.Time = 600000
+                  settings.TaskTray.HoverPopupper.AdjustStep = 1
+              End Sub)
+        Cursor.Position = New Point(400, 400)
+        Run("ntfTrayIcon_MouseMove", Form.ntfTrayIcon, New MouseEventArgs(MouseButtons.None, 0, 0, 0, 0))
+        Dim before As Long = MemoryAfterRedraws(20)
+
+        ' A replaced icon left alive holds at least the 1 KiB of its 16x16 image.
+        Assert.InRange(MemoryAfterRedraws(100) - before, Long.MinValue, 100 * 1024 \ 2)
+    End Sub
+
     <Fact>
     Sub SimulateWay_MovesThePointerBackToTheHoverPointAndRightClicks()
         Registry("a.txt")
