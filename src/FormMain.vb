@@ -403,7 +403,7 @@ Public Class FormMain
 
     Private Sub UnLocked_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles UnLocked.Changed
         ' Rebuilding is required because hidden entries depend on UnLocked.
-        tsmSecretMenu.Image = CType(If(UnLocked.Value, My.Resources.Open, My.Resources.Close), Image)
+        tsmSecretMenu.Image = If(UnLocked.Value, My.Resources.Open, My.Resources.Close)
         tsmSecretMenuShow.Enabled = Not UnLocked.Value
         tsmSecretMenuHide.Enabled = UnLocked.Value
 
@@ -948,7 +948,7 @@ Public Class FormMain
         End If
 
         ' IconImageScale is a single byte used for both sides. 24 gives 24x24.
-        strip.ImageScalingSize = New Size(CInt(Setting.Manager.SystemSettings.LaunchMenu.IconImageScale), CInt(Setting.Manager.SystemSettings.LaunchMenu.IconImageScale))
+        strip.ImageScalingSize = New Size(Setting.Manager.SystemSettings.LaunchMenu.IconImageScale, Setting.Manager.SystemSettings.LaunchMenu.IconImageScale)
         strip.Tag = directory
 
         Return strip
